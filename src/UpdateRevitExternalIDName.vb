@@ -58,11 +58,9 @@ Public Class UpdateRevitExternalIDName
             ' counters.
             Dim elemFiltered As List(Of Autodesk.Revit.Element) = _
                     rvtUtility.FilterByType(revApp, GetType(Autodesk.Revit.Elements.Room))
-            Dim tempInt As Integer
             For Each room As Autodesk.Revit.Element In elemFiltered
-                tempInt = rvtUtility.writeElemIDtoParam(room, "RevitExternalIDName")
                 ' Only a return of 1 counts as processed; anything else counts as not processed.
-                If tempInt = 1 Then
+                If rvtUtility.writeElemIDtoParam(room, "RevitExternalIDName") = 1 Then
                     iCountSuceeded += 1
                 Else
                     iCountFailed += 1
@@ -72,8 +70,7 @@ Public Class UpdateRevitExternalIDName
             'get all elements
             Dim elemList As ElementSet = rvtUtility.GetAllModelElements(revApp)
             For Each elem As Autodesk.Revit.Element In elemList
-                tempInt = rvtUtility.writeElemIDtoParam(elem, "RevitExternalIDName")
-                If tempInt = 1 Then
+                If rvtUtility.writeElemIDtoParam(elem, "RevitExternalIDName") = 1 Then
                     iCountSuceeded += 1
                 Else
                     iCountFailed += 1

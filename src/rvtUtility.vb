@@ -39,7 +39,7 @@ Public Class rvtUtility
         Dim typeFilter As Autodesk.Revit.Filter = rvtApp.Create.Filter.NewTypeFilter(rvtTypeFilter)
 
         'Applies filter and returns the elements to elementList
-        Dim i As Integer = rvtApp.ActiveDocument.Elements(typeFilter, elementList)
+        rvtApp.ActiveDocument.Elements(typeFilter, elementList)
 
         Return elementList
     End Function
