@@ -13,7 +13,7 @@ Public Class rvtUtility
 
         Dim elemIterator As IEnumerator = revitApp.ActiveDocument.Elements
         While elemIterator.MoveNext
-            Dim elem As Autodesk.Revit.Element = CType(elemIterator.Current, Autodesk.Revit.Element)
+            Dim elem As Autodesk.Revit.Element = elemIterator.Current
 
             If TypeName(elem) = elemType Then
                 elementSet.Insert(elem)
@@ -88,7 +88,7 @@ Public Class rvtUtility
         opt.DetailLevel = Geometry.Options.DetailLevels.Fine
         elemIterator = app.ActiveDocument.Elements
         While elemIterator.MoveNext
-            Dim elem As Autodesk.Revit.Element = CType(elemIterator.Current, Autodesk.Revit.Element)
+            Dim elem As Autodesk.Revit.Element = elemIterator.Current
             If TypeOf elem IsNot Autodesk.Revit.Symbol AndAlso _
                 TypeOf elem IsNot Autodesk.Revit.Elements.FamilyBase Then
                 'Eliminate everything uninteresting
